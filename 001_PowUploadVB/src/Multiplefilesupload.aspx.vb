@@ -1,0 +1,64 @@
+' Before compiling, add the reference to ..\Bin\Element-IT.PowUpload.dll
+Imports ElementIT.PowUpload
+
+Public Class Multiplefilesupload
+    Inherits System.Web.UI.Page
+
+#Region " Web Form Designer Generated Code "
+
+    'This call is required by the Web Form Designer.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+
+    End Sub
+
+    'Placeholder declaration required by the Web Form Designer.
+    Private designerPlaceholderDeclaration As System.Object
+
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+        'CODEGEN: This method call is required by the Web Form Designer
+        'Do not modify it using the code editor.
+        InitializeComponent()
+    End Sub
+
+#End Region
+
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Reset the result output
+        Result.Text = ""
+
+        ' If an upload is in progress and the upload results are available, we get the instance of the 
+        ' existing Upload object.
+        Dim myUpload As New Upload(Request.QueryString("UploadID"))
+
+        If Not myUpload.LastError Is Nothing Then
+            Response.Write("Exception: " & myUpload.LastError.ToString() & " <br><hr>")
+            Return
+        End If
+
+        ' Get the destination directory for uploaded files
+        Dim destinationDirectory As String
+        destinationDirectory = Server.MapPath("") & "\UploadedFiles\"
+
+        ' Loop thru uploaded files
+        Dim i As Integer
+        For i = 0 To myUpload.Files.Count - 1
+            ' Get the file
+            Dim upFile As UploadedFile = myUpload.Files(i)
+            If upFile.SafeFileName = "" Then
+                Continue For
+            End If
+
+            Result.Text &= "File <b>" & upFile.SafeFileName & "</b> was uploaded successfully<br>"
+            Result.Text &= "File size: <b>" & upFile.ContentLength & " bytes</b><br>"
+            Result.Text &= "File content type: <b>" & upFile.ContentType & "</b><br>"
+            Result.Text &= "File path on the client computer: <b>" & upFile.ClientFilePath & "</b><br>"
+            Result.Text &= "File field name in form: <b>" & upFile.FieldName & "</b><br>"
+            Result.Text &= "File temp path: <b>" & upFile.TempFileName & "</b><br>"
+
+            ' Save the file in its original name
+            upFile.SaveAs(destinationDirectory & upFile.SafeFileName, True)
+            Result.Text &= "File was saved to folder <b>" & destinationDirectory & "</b><br><hr>"
+        Next
+    End Sub
+
+End Class

@@ -1,0 +1,57 @@
+' Before compiling, add the reference to ..\Bin\Element-IT.PowUpload.dll
+Imports ElementIT.PowUpload
+
+Public Class Singlepageupload
+    Inherits System.Web.UI.Page
+
+#Region " Web Form Designer Generated Code "
+
+    'This call is required by the Web Form Designer.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+
+    End Sub
+
+    'Placeholder declaration required by the Web Form Designer.
+    Private designerPlaceholderDeclaration As System.Object
+
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+        'CODEGEN: This method call is required by the Web Form Designer
+        'Do not modify it using the code editor.
+        InitializeComponent()
+    End Sub
+
+#End Region
+
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Reset the result output
+        Result.Text = ""
+
+        If (Upload.IsUploadInitialized()) Then
+            ' Create PowUpload instance
+            Dim myUpload As New Upload()
+
+            ' Get the destination directory for the uploaded file
+            Dim uploadDirectory As String
+            uploadDirectory = Server.MapPath("") & "\UploadedFiles\"
+
+            ' Get the uploaded file
+            Dim upFile As UploadedFile
+            upFile = myUpload.Files("file1")
+
+            ' Output the data about the file
+            Result.Text &= "<hr>File <b>" & upFile.SafeFileName & "</b> was uploaded successfully<br>"
+            Result.Text &= "File size: <b>" & upFile.ContentLength & " bytes</b><br>"
+            Result.Text &= "File content type: <b>" & upFile.ContentType & "</b><br>"
+            Result.Text &= "File path on the client computer: <b>" & upFile.ClientFilePath & "</b><br>"
+            Result.Text &= "File field name in form: <b>" & upFile.FieldName & "</b><br>"
+            Result.Text &= "File temp path: <b>" & upFile.TempFileName & "</b><br>"
+
+            ' Save the file with its original name
+            upFile.SaveAs(uploadDirectory & upFile.SafeFileName, True)
+            Result.Text &= "File was saved to folder <b>" & uploadDirectory & "</b><br><hr>"
+
+        End If
+
+    End Sub
+
+End Class
