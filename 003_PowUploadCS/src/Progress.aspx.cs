@@ -30,7 +30,7 @@ namespace PowUploadCS
 			else
 				ProgressWidth = "1";
 
-			if ((myProgress.UploadStatus == ElementIT.PowUpload.UploadState.Uploaded) 
+			if ((myProgress.UploadStatus == ElementIT.PowUpload.UploadState.Scheduled) 
 				|| (myProgress.UploadStatus == ElementIT.PowUpload.UploadState.Uploading))				
 				metaRefresh = "<meta http-equiv=\"Refresh\" content=\"1;URL=Progress.aspx?UploadID=" + Request.QueryString.Get("UploadID") + "\">";
 			else

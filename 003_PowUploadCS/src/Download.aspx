@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="false" Codebehind="Download.aspx.cs" Inherits="PowUploadCS.Download" %>
