@@ -1,0 +1,1 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="Download.aspx.vb" Inherits="PowUploadVB.Download" %>
