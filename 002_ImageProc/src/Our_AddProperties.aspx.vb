@@ -70,7 +70,7 @@ Public Class AddProperties
         txtKeywords.Value = ""
         txtSubject.Value = ""
 
-        Dim img As Image = Image.FromFile(fileName)
+        Dim img As Image = Image.FromFile(System.IO.Path.GetFullPath(fileName))
 
         'GET: Properties
         Dim myPropItems As Imaging.PropertyItem()
@@ -100,7 +100,7 @@ Public Class AddProperties
         If (Request.Form("IMGPATH") <> "") Then
             IMGPATH = Request.Form("IMGPATH")
             Dim savePath As String = Server.MapPath("") & "\UploadedFiles\"
-            Dim fileName As String = Server.MapPath("") & "\" & IMGPATH.Replace("/", "\")
+            Dim fileName As String = System.IO.Path.GetFullPath(Server.MapPath("") & "\" & IMGPATH.Replace("/", "\"))
 
             If Not IsInsideFolder(fileName, Server.MapPath("")) Then
                 Exit Sub
@@ -149,7 +149,7 @@ Public Class AddProperties
             myPropItem.Type = CShort(1)
             img.SetPropertyItem(myPropItem)
 
-            img.Save(savePath & "withprops_" & System.IO.Path.GetFileName(IMGPATH), GetImageFormat(IMGPATH))
+            img.Save(System.IO.Path.GetFullPath(savePath & "withprops_" & System.IO.Path.GetFileName(IMGPATH)), GetImageFormat(IMGPATH))
 
             IMGWITHPROPSPATH = "UploadedFiles/" & "withprops_" & System.IO.Path.GetFileName(IMGPATH)
         End If
@@ -158,8 +158,8 @@ Public Class AddProperties
 
     Private Function IsInsideFolder(ByVal path As String, ByVal folder As String) As Boolean
         Dim root As String = System.IO.Path.GetFullPath(folder)
-        If Not root.EndsWith("\") Then
-            root = root & "\"
+        If Not root.EndsWith(System.IO.Path.DirectorySeparatorChar) Then
+            root = root & System.IO.Path.DirectorySeparatorChar
         End If
         Return System.IO.Path.GetFullPath(path).ToLower().StartsWith(root.ToLower())
     End Function

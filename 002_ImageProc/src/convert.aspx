@@ -6,6 +6,8 @@
 	</head>
 	<body bgColor="silver" leftMargin="0" background="images/gradient.gif" topMargin="0">
 		<form name="f4" action="convert.aspx" encType="multipart/form-data" method="post" runat="server">
+			<input type="file" name="file1"> <input id="btnUploadFile" type="button" value="Upload image" runat="server">
+			<input type="hidden" name="IMGPATH" value="<%= IMGPATH %>">
 			<div id="resizesh" style=" WIDTH: 400px; FONT: 11px verdana; POSITION: absolute; HEIGHT: 300px; LEFT: 17px; TOP: 132px;width: 853px; height: 775px;">
 				<table width="853" height="199" align="left">
 					<tbody>
@@ -23,6 +25,7 @@
 				<p>
 					<input id="btnConvert" style="width: 132px" type="button" value="Convert image" name="btnConvert"
 						runat="server"></p>
+				<p><img src="<%= IMGPATH %>?<%= Rand.Next() %>"> <img src="<%= CONVIMGPATH %>?<%= Rand.Next() %>"></p>
 			</div>
 		</form>
 	</body>

@@ -66,7 +66,7 @@ Public Class _Convert
 
     Private Function GetPathInside(ByVal baseDir As String, ByVal relPath As String) As String
         Dim root As String = Path.GetFullPath(baseDir)
-        If Not root.EndsWith("\") Then root = root & "\"
+        If Not root.EndsWith(Path.DirectorySeparatorChar) Then root = root & Path.DirectorySeparatorChar
         Dim full As String = Path.GetFullPath(Path.Combine(root, relPath))
         If String.Compare(full, 0, root, 0, root.Length, True) <> 0 Then
             Throw New System.Web.HttpException(400, "Invalid image path")

@@ -69,7 +69,7 @@ Public Class CutRegion
             Dim newImage As Bitmap = New Bitmap(region.Width, region.Height)
             g = Graphics.FromImage(newImage)
             g.DrawImage(b, 0, 0, region, GraphicsUnit.Pixel)
-            newImage.Save(uploadpath & cuttedname, GetImageFormat(IMGPATH))
+            newImage.Save(Path.GetFullPath(uploadpath & cuttedname), GetImageFormat(IMGPATH))
             CUTEDIMGPATH = "UploadedFiles/" + cuttedname
 
         End If
@@ -77,7 +77,7 @@ Public Class CutRegion
     End Sub
     Private Function GetPathInside(ByVal baseDir As String, ByVal relPath As String) As String
         Dim root As String = Path.GetFullPath(baseDir)
-        If Not root.EndsWith("\") Then root = root & "\"
+        If Not root.EndsWith(Path.DirectorySeparatorChar) Then root = root & Path.DirectorySeparatorChar
         Dim full As String = Path.GetFullPath(Path.Combine(root, relPath))
         If String.Compare(full, 0, root, 0, root.Length, True) <> 0 Then
             Throw New System.Web.HttpException(400, "Invalid image path")

@@ -6,6 +6,8 @@
 	</head>
 	<body bgColor="silver" leftMargin="0" background="images/gradient.gif" topMargin="0">
 		<form name="f2" action="resize.aspx" encType="multipart/form-data" method="post" runat="server">
+			<input type="file" name="file1"> <input id="btnUploadFile" type="button" value="Upload image" runat="server">
+			<input type="hidden" name="IMGPATH" value="<%= IMGPATH %>">
 			<div id="resizesh" style=" WIDTH: 400px; FONT: 11px verdana; POSITION: absolute; HEIGHT: 300px; LEFT: 17px; TOP: 132px">
 				<table width="853" height="199" align="left">
 					<tbody>
@@ -31,6 +33,7 @@
 				<p>
 					<input id="btnMake" style=" WIDTH: 128px" type="button" value="Make thumbnail" name="btnMake"
 						runat="server"></p>
+				<p><img src="<%= IMGPATH %>?<%= Rand.Next() %>"> <img src="<%= THUMBIMGPATH %>?<%= Rand.Next() %>"></p>
 			</div></form>
 	</body>
 </html>

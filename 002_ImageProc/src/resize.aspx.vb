@@ -76,7 +76,7 @@ Public Class Resize
             If Request.Form("shade") = "1" Then
                 AddShade(thumbBmp)
             End If
-            thumbBmp.Save(uploadpath & thumbname, GetImageFormat(IMGPATH))
+            thumbBmp.Save(Path.GetFullPath(uploadpath & thumbname), GetImageFormat(IMGPATH))
             THUMBIMGPATH = "UploadedFiles/" + thumbname
         End If
     End Sub
@@ -88,25 +88,25 @@ Public Class Resize
         Dim g As Graphics = Graphics.FromImage(bmp)
 
 
-        Dim img_rightshade As System.Drawing.Image = System.Drawing.Image.FromFile(Server.MapPath("") & "\images\shade_right.gif")
+        Dim img_rightshade As System.Drawing.Image = System.Drawing.Image.FromFile(Path.GetFullPath(Server.MapPath("") & "\images\shade_right.gif"))
         g.DrawImage(img_rightshade, bmp.Width - img_rightshade.Width, 0, img_rightshade.Width, bmp.Height)
 
-        Dim img_shade_bottom As System.Drawing.Image = System.Drawing.Image.FromFile(Server.MapPath("") & "\images\shade_bottom.gif")
+        Dim img_shade_bottom As System.Drawing.Image = System.Drawing.Image.FromFile(Path.GetFullPath(Server.MapPath("") & "\images\shade_bottom.gif"))
         g.DrawImage(img_shade_bottom, 0, bmp.Height - img_shade_bottom.Height, bmp.Width, img_shade_bottom.Height)
 
-        Dim img_shade_right_top As System.Drawing.Image = System.Drawing.Image.FromFile(Server.MapPath("") & "\images\shade_right_top.gif", False)
+        Dim img_shade_right_top As System.Drawing.Image = System.Drawing.Image.FromFile(Path.GetFullPath(Server.MapPath("") & "\images\shade_right_top.gif"), False)
         g.DrawImage(img_shade_right_top, bmp.Width - img_shade_right_top.Width, 0, img_shade_right_top.Width, img_shade_right_top.Height)
 
-        Dim img_shade_right_bottom As System.Drawing.Image = System.Drawing.Image.FromFile(Server.MapPath("") & "\images\shade_right_bottom.gif")
+        Dim img_shade_right_bottom As System.Drawing.Image = System.Drawing.Image.FromFile(Path.GetFullPath(Server.MapPath("") & "\images\shade_right_bottom.gif"))
         g.DrawImage(img_shade_right_bottom, bmp.Width - img_shade_right_bottom.Width, bmp.Height - img_shade_right_bottom.Height, img_shade_right_bottom.Width, img_shade_right_bottom.Height)
 
-        Dim img_left_bottom As System.Drawing.Image = System.Drawing.Image.FromFile(Server.MapPath("") & "\images\shade_left_bottom.gif")
+        Dim img_left_bottom As System.Drawing.Image = System.Drawing.Image.FromFile(Path.GetFullPath(Server.MapPath("") & "\images\shade_left_bottom.gif"))
         g.DrawImage(img_left_bottom, 0, bmp.Height - img_left_bottom.Height, img_left_bottom.Width, img_left_bottom.Height)
     End Sub
 
     Private Function GetPathInside(ByVal baseDir As String, ByVal relPath As String) As String
         Dim root As String = Path.GetFullPath(baseDir)
-        If Not root.EndsWith("\") Then root = root & "\"
+        If Not root.EndsWith(Path.DirectorySeparatorChar) Then root = root & Path.DirectorySeparatorChar
         Dim full As String = Path.GetFullPath(Path.Combine(root, relPath))
         If String.Compare(full, 0, root, 0, root.Length, True) <> 0 Then
             Throw New System.Web.HttpException(400, "Invalid image path")

@@ -5,7 +5,9 @@
 		<title>Watermark</title>
 	</head>
 	<body bgColor="silver" leftMargin="0" background="images/gradient.gif" topMargin="0">
-		<form name="f1" action="watermark.aspx" encType="" method="post" runat="server">
+		<form name="f1" action="watermark.aspx" encType="multipart/form-data" method="post" runat="server">
+			<input type="file" name="file1"> <input id="btnUploadFile" type="button" value="Upload image" runat="server">
+			<input type="hidden" name="IMGPATH" value="<%= IMGPATH %>">
 			<div id="RESIZESH" style=" WIDTH: 400px; FONT: 11px verdana; POSITION: absolute; HEIGHT: 300px; LEFT: 17px; TOP: 132px">
 				<table width="100%" height="100%">
 					<tr>
@@ -25,6 +27,7 @@
 							<input id="btnAdd" style=" WIDTH: 108px; HEIGHT: 26px" type="button" value="Add WaterMark"
 								name="btnAdd" runat="server"></td>
 						<td width="385" height="100%">
+							<img src="<%= IMGPATH %>?<%= Rand.Next() %>">
 							<% response.write("<image id='myImage' src=" & imgwithmarkpath & "  border='0'>") %>
 						</td>
 					</tr>

@@ -61,7 +61,7 @@ Public Class Watermark
 
             Dim g As Graphics = Graphics.FromImage(b)
             If Request.Form("marktype") = "image" Then
-                Dim BM As New Bitmap(Server.MapPath("") & "\Images\logo.gif")
+                Dim BM As New Bitmap(Path.GetFullPath(Server.MapPath("") & "\images\logo.gif"))
                 g.DrawImage(BM, 30, 30)
             ElseIf Request.Form("marktype") = "text" Then
 
@@ -87,7 +87,7 @@ Public Class Watermark
 
             End If
 
-            b.Save(uploadpath & "water_" & System.IO.Path.GetFileName(IMGPATH), GetImageFormat(IMGPATH))
+            b.Save(Path.GetFullPath(uploadpath & "water_" & System.IO.Path.GetFileName(IMGPATH)), GetImageFormat(IMGPATH))
 
             IMGWITHMARKPATH = "UploadedFiles/" + "water_" & System.IO.Path.GetFileName(IMGPATH)
 
@@ -118,7 +118,7 @@ Public Class Watermark
 
     Private Function GetPathInside(ByVal baseDir As String, ByVal relPath As String) As String
         Dim root As String = Path.GetFullPath(baseDir)
-        If Not root.EndsWith("\") Then root = root & "\"
+        If Not root.EndsWith(Path.DirectorySeparatorChar) Then root = root & Path.DirectorySeparatorChar
         Dim full As String = Path.GetFullPath(Path.Combine(root, relPath))
         If String.Compare(full, 0, root, 0, root.Length, True) <> 0 Then
             Throw New System.Web.HttpException(400, "Invalid image path")

@@ -56,6 +56,16 @@ Public Class Site
         End Try
     End Function
 
+    ''' <summary>Posts the page back as its button's __doPostBack does, with the page's own hidden state.</summary>
+    Public Function PostBack(ByVal page As String, ByVal button As String, ByVal ParamArray fields As String()()) As String
+        Dim form As New List(Of String()) From {New String() {"__EVENTTARGET", button}}
+        For Each m As Match In Regex.Matches([Get](page), "name=""(__VIEWSTATE|__EVENTVALIDATION)"" id=""\w+"" value=""([^""]*)""")
+            form.Add(New String() {m.Groups(1).Value, m.Groups(2).Value})
+        Next
+        form.AddRange(fields)
+        Return Post(page, form.ToArray())
+    End Function
+
     Public Function Saved(ByVal name As String) As String
         Return File.ReadAllText(Path.Combine(Folder, "UploadedFiles", name))
     End Function
