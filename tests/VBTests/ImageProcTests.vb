@@ -16,10 +16,6 @@ Public Class ImageProcTests
         Me.site = site
     End Sub
 
-    Private Shared Function F(ByVal ParamArray field As String()) As String()
-        Return field
-    End Function
-
     Private Function Written(ByVal name As String) As Bitmap
         Return New Bitmap(New MemoryStream(File.ReadAllBytes(Path.Combine(site.Folder, "UploadedFiles", name))))
     End Function

@@ -66,6 +66,11 @@ Public Class Site
         Return Post(page, form.ToArray())
     End Function
 
+    ''' <summary>A form field: {name, value} or {name, file name, content}.</summary>
+    Public Shared Function F(ByVal ParamArray field As String()) As String()
+        Return field
+    End Function
+
     Public Function Saved(ByVal name As String) As String
         Return File.ReadAllText(Path.Combine(Folder, "UploadedFiles", name))
     End Function

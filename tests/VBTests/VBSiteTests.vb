@@ -14,10 +14,6 @@ Public Class VBSiteTests
         Me.site = site
     End Sub
 
-    Private Shared Function F(ByVal ParamArray field As String()) As String()
-        Return field
-    End Function
-
     <Fact>
     Public Sub IndexLinksEveryPage()
         Dim page As String = site.Get("")
