@@ -3,6 +3,7 @@ using System.IO;
 using System.Net;
 using PowUploadLicense;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -26,16 +27,6 @@ namespace Tests
 			this.site = site;
 		}
 
-		private static string[] F(params string[] field)
-		{
-			return field;
-		}
-
-		private string Saved(string name)
-		{
-			return File.ReadAllText(Path.Combine(site.Folder, "UploadedFiles", name));
-		}
-
 		[Fact]
 		public void IndexLinksEveryPage()
 		{
@@ -48,7 +39,7 @@ namespace Tests
 		public void SimpleUploadSavesEachFileAndShowsTheComment()
 		{
 			string page = site.Post("Simpleupload.aspx", F("file1", "simple.txt", "one"), F("file2", "", ""), F("comment", "a note"));
-			Assert.Equal("one", Saved("simple.txt"));
+			Assert.Equal("one", site.Saved("simple.txt"));
 			Assert.Contains("File field name in the form: <b>file1</b>", page);
 			Assert.DoesNotContain("<b>file2</b>", page);
 			Assert.Contains("Comment: <b>a note</b>", page);
@@ -61,7 +52,7 @@ namespace Tests
 			string page = site.Post("Singlepageupload.aspx", F("file1", "single.txt", "two"));
 			Assert.Contains("name=\"file1\"", page);
 			Assert.Contains("File <b>single.txt</b> was uploaded successfully", page);
-			Assert.Equal("two", Saved("single.txt"));
+			Assert.Equal("two", site.Saved("single.txt"));
 		}
 
 		[Fact]
@@ -73,7 +64,7 @@ namespace Tests
 			Assert.Contains("Uploaded: 0%", progress);
 			string page = site.Post("Multiplefilesupload.aspx?UploadID=" + id, F("file1", "multi1.txt", "3"), F("file2", "multi2.txt", "4"));
 			Assert.Contains("File <b>multi2.txt</b> was uploaded successfully", page);
-			Assert.Equal("4", Saved("multi2.txt"));
+			Assert.Equal("4", site.Saved("multi2.txt"));
 			progress = site.Get("Progress.aspx?UploadID=" + id);
 			Assert.Contains("top.close()", progress);
 			Assert.Contains("Uploaded: 100%", progress);
@@ -94,8 +85,8 @@ namespace Tests
 			string name = Guid.NewGuid().ToString("N");
 			site.Post("ReplaceCode.aspx", F("file1", "C:\\My Documents\\" + name + ".txt", "windows"));
 			site.Post("ReplaceCode.aspx", F("file1", "/home/user/" + name + ".doc", "unix"));
-			Assert.Equal("windows", Saved(name + ".txt"));
-			Assert.Equal("unix", Saved(name + ".doc"));
+			Assert.Equal("windows", site.Saved(name + ".txt"));
+			Assert.Equal("unix", site.Saved(name + ".doc"));
 		}
 
 		[Fact]
@@ -104,7 +95,7 @@ namespace Tests
 			string name = Guid.NewGuid().ToString("N") + ".txt";
 			Assert.Contains("File was saved", site.Post("ReplaceCode.aspx", F("file1", name, "first")));
 			Assert.Contains("already exists. Set the overwrite parameter", site.Post("ReplaceCode.aspx", F("file1", name, "second")));
-			Assert.Equal("first", Saved(name));
+			Assert.Equal("first", site.Saved(name));
 		}
 
 		[Fact]
@@ -135,8 +126,8 @@ namespace Tests
 		public void UploadIsRefusedWhenTheTrialIsOver()
 		{
 			string name = Guid.NewGuid().ToString("N") + ".txt";
-			Assert.Contains("Exception: " + Constants.TrialPeriodEnds, site.Post("Multiplefilesupload.aspx?UploadID=late", new[] { "file1", name, "7" }));
-			site.Post("Simpleupload.aspx", new[] { "file1", name, "7" });
+			Assert.Contains("Exception: " + Constants.TrialPeriodEnds, site.Post("Multiplefilesupload.aspx?UploadID=late", F("file1", name, "7")));
+			site.Post("Simpleupload.aspx", F("file1", name, "7"));
 			Assert.False(File.Exists(Path.Combine(site.Folder, "UploadedFiles", name)));
 		}
 	}

@@ -12,12 +12,7 @@ namespace Tests
 		static LicenseTests()
 		{
 			Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", registry);
-			WriteRegistry();
-		}
-
-		private static void WriteRegistry()
-		{
-			Site.Run("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PowUploadLicense.exe") + " writeregistry", registry);
+			Site.WriteRegistry(registry);
 		}
 
 		[Fact]
@@ -25,7 +20,7 @@ namespace Tests
 		{
 			string record = Directory.GetFiles(registry, "values.xml", SearchOption.AllDirectories)[0];
 			string first = File.ReadAllText(record);
-			WriteRegistry();
+			Site.WriteRegistry(registry);
 			Assert.Equal(first, File.ReadAllText(record));
 			Assert.Equal(30, License.DaysRemaining);
 		}

@@ -18,7 +18,7 @@ namespace Tests
 		public Site(string folder, bool trial)
 		{
 			Folder = Path.Combine(Root, folder);
-			if (trial) Run("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PowUploadLicense.exe") + " writeregistry", Registry);
+			if (trial) WriteRegistry(Registry);
 			TcpListener listener = new TcpListener(IPAddress.Loopback, 0);
 			listener.Start();
 			int port = ((IPEndPoint)listener.LocalEndpoint).Port;
@@ -44,6 +44,12 @@ namespace Tests
 			Process p = Start(file, args, registry);
 			p.WaitForExit();
 			if (p.ExitCode != 0) throw new Exception(file + " " + args + " exited with " + p.ExitCode);
+		}
+
+		/// <summary>Starts the trial in that registry, as the setup does.</summary>
+		public static void WriteRegistry(string registry)
+		{
+			Run("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PowUploadLicense.exe") + " writeregistry", registry);
 		}
 
 		public string Get(string page)
@@ -73,6 +79,17 @@ namespace Tests
 				if (e.Response == null) throw;
 				return new StreamReader(e.Response.GetResponseStream()).ReadToEnd();
 			}
+		}
+
+		/// <summary>A form field: {name, value} or {name, file name, content}.</summary>
+		public static string[] F(params string[] field)
+		{
+			return field;
+		}
+
+		public string Saved(string name)
+		{
+			return File.ReadAllText(Path.Combine(Folder, "UploadedFiles", name));
 		}
 
 		public void Dispose()
