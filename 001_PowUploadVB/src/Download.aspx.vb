@@ -27,7 +27,7 @@ Public Class Download
 
         ' Check if the file exists in the upload folder
         If Not IsInUploadFolder(filePath) OrElse Not File.Exists(filePath) Then
-            Response.Write("File " & filePath & " not exists!")
+            Response.Write("File " & Server.HtmlEncode(filePath) & " not exists!")
             Return
         End If
 
@@ -70,7 +70,8 @@ Public Class Download
                 position += size
             End While
         Catch ex As Exception
-            ' File open/read error. We do not do anything in this example.
+            ' File open/read error: end the request with the error, not with a short download
+            Throw
         Finally
             If Not fileReader Is Nothing Then
                 fileReader.Close()

@@ -48,11 +48,11 @@ Public Class Multiplefilesupload
                 Continue For
             End If
 
-            Result.Text &= "File <b>" & upFile.SafeFileName & "</b> was uploaded successfully<br>"
+            Result.Text &= "File <b>" & Server.HtmlEncode(upFile.SafeFileName) & "</b> was uploaded successfully<br>"
             Result.Text &= "File size: <b>" & upFile.ContentLength & " bytes</b><br>"
-            Result.Text &= "File content type: <b>" & upFile.ContentType & "</b><br>"
-            Result.Text &= "File path on the client computer: <b>" & upFile.ClientFilePath & "</b><br>"
-            Result.Text &= "File field name in form: <b>" & upFile.FieldName & "</b><br>"
+            Result.Text &= "File content type: <b>" & Server.HtmlEncode(upFile.ContentType) & "</b><br>"
+            Result.Text &= "File path on the client computer: <b>" & Server.HtmlEncode(upFile.ClientFilePath) & "</b><br>"
+            Result.Text &= "File field name in form: <b>" & Server.HtmlEncode(upFile.FieldName) & "</b><br>"
             Result.Text &= "File temp path: <b>" & upFile.TempFileName & "</b><br>"
 
             ' Save the file in its original name

@@ -48,7 +48,7 @@ Public Class Progress
         ' Write HTML code to continue to update the progress, if the upload
         ' is in progress or scheduled. Otherwise, auto-close the window
         If myProgress.UploadStatus = UploadState.Uploading Or myProgress.UploadStatus = UploadState.Scheduled Then
-            metaRefresh = "<meta http-equiv=" & Chr(34) & "Refresh" & Chr(34) & " content=" & Chr(34) & "1;URL=Progress.aspx?UploadID=" & Request.QueryString("UploadID") & Chr(34) & ">"
+            metaRefresh = "<meta http-equiv=" & Chr(34) & "Refresh" & Chr(34) & " content=" & Chr(34) & "1;URL=Progress.aspx?UploadID=" & Server.UrlEncode(Request.QueryString("UploadID")) & Chr(34) & ">"
         Else
             closeScript = "<script language='javascript'>top.close();</script>"
         End If

@@ -38,9 +38,9 @@ Public Class ReplaceCode
         Dim upFile As UploadedFile = files("file1")
 
         ' Output the data about the file
-        Result.Text &= "File <b>" & upFile.FileName & "</b> was uploaded successfully<br>"
+        Result.Text &= "File <b>" & Server.HtmlEncode(upFile.FileName) & "</b> was uploaded successfully<br>"
         Result.Text &= "File size: <b>" & upFile.ContentLength & " bytes</b><br>"
-        Result.Text &= "File content type: <b>" & upFile.ContentType & "</b><br>"
+        Result.Text &= "File content type: <b>" & Server.HtmlEncode(upFile.ContentType) & "</b><br>"
 
         ' Save the file with its original name
         If upFile.FileName <> "" Then

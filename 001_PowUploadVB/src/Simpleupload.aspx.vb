@@ -42,11 +42,11 @@ Public Class Simpleupload
                 Continue For
             End If
 
-            Result.Text &= "File <b>" & upFile.SafeFileName & "</b> was uploaded successfully<br>"
+            Result.Text &= "File <b>" & Server.HtmlEncode(upFile.SafeFileName) & "</b> was uploaded successfully<br>"
             Result.Text &= "File size: <b>" & upFile.ContentLength & " bytes</b><br>"
-            Result.Text &= "File content type: <b>" & upFile.ContentType & "</b><br>"
-            Result.Text &= "File path on the client computer: <b>" & upFile.ClientFilePath & "</b><br>"
-            Result.Text &= "File field name in the form: <b>" & upFile.FieldName & "</b><br>"
+            Result.Text &= "File content type: <b>" & Server.HtmlEncode(upFile.ContentType) & "</b><br>"
+            Result.Text &= "File path on the client computer: <b>" & Server.HtmlEncode(upFile.ClientFilePath) & "</b><br>"
+            Result.Text &= "File field name in the form: <b>" & Server.HtmlEncode(upFile.FieldName) & "</b><br>"
             Result.Text &= "File temp path: <b>" & upFile.TempFileName & "</b><br>"
 
             ' Save the file in its original name
@@ -54,7 +54,7 @@ Public Class Simpleupload
             Result.Text &= "File was saved to folder <b>" & destinationDirectory & "</b><br><hr>"
         Next
 
-        Result.Text &= "Comment: <b>" & Request.Form("comment") & "</b><br>"
+        Result.Text &= "Comment: <b>" & Server.HtmlEncode(Request.Form("comment")) & "</b><br>"
 
     End Sub
 

@@ -56,6 +56,7 @@ namespace ImageProc
 			if ((upload.Files!=null)&&(upload.Files.Count>0)) 
 			{
 				ElementIT.PowUpload.UploadedFile file=upload.Files["file1"];
+				if (Array.IndexOf(new string[] {".jpg", ".jpeg", ".gif", ".png", ".bmp"}, Path.GetExtension(file.SafeFileName).ToLower()) < 0) return;
 				file.SaveAs(UploadDirectory + file.SafeFileName,true);
 				IMGPATH = "UploadedFiles/" +  file.SafeFileName;
 			}                
@@ -80,6 +81,7 @@ namespace ImageProc
 				// convert image
 				System.Drawing.Image img = System.Drawing.Image.FromFile(sourcePath);
 				img.Save(targetPath, ParseImageFormat(Request.Form["convertto"]));
+				img.Dispose();
 
 
 				// add to web page

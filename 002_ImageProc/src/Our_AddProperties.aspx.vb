@@ -48,6 +48,7 @@ Public Class AddProperties
         If uploader.Files.Count > 0 Then
             'saves the file sent from the client
             file1 = uploader.Files("file1")
+            If Array.IndexOf(New String() {".jpg", ".jpeg", ".gif", ".png", ".bmp"}, System.IO.Path.GetExtension(file1.SafeFileName).ToLower()) < 0 Then Exit Sub
 
             file1.SaveAs(savePath & file1.SafeFileName, True)
             IMGPATH = "UploadedFiles/" & file1.SafeFileName
@@ -90,10 +91,11 @@ Public Class AddProperties
                 Case 40095
                     txtSubject.Value = Encoding.Unicode.GetString(myPropItem.Value)
                 Case Else
-                    customProps.Text += "id:&nbsp;" & myPropItem.Id.ToString() & "&nbsp;Type:&nbsp;" & myPropItem.Type.ToString() & "&nbsp;Value:&nbsp;" & System.Text.Encoding.Unicode.GetString(myPropItem.Value).ToString()
-                    customProps.Text += myPropItem.Id.ToString & "    " & System.Text.Encoding.ASCII.GetString(myPropItem.Value).ToString
+                    customProps.Text += "id:&nbsp;" & myPropItem.Id.ToString() & "&nbsp;Type:&nbsp;" & myPropItem.Type.ToString() & "&nbsp;Value:&nbsp;" & Server.HtmlEncode(System.Text.Encoding.Unicode.GetString(myPropItem.Value).ToString())
+                    customProps.Text += myPropItem.Id.ToString & "    " & Server.HtmlEncode(System.Text.Encoding.ASCII.GetString(myPropItem.Value).ToString)
             End Select
         Next myPropItem
+        img.Dispose()
     End Sub
 
     Private Sub btnSetProps_ServerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSetProps.ServerClick
@@ -112,7 +114,11 @@ Public Class AddProperties
             Dim myPropItems As Imaging.PropertyItem()
             Dim myPropItem As Imaging.PropertyItem
             myPropItems = img.PropertyItems
-            myPropItem = myPropItems(0)
+            If myPropItems.Length > 0 Then
+                myPropItem = myPropItems(0)
+            Else
+                myPropItem = Activator.CreateInstance(GetType(Imaging.PropertyItem), True)
+            End If
 
             Dim values As Byte() = Encoding.Unicode.GetBytes(txtTitle.Value)
             myPropItem.Id = 40091
@@ -150,6 +156,7 @@ Public Class AddProperties
             img.SetPropertyItem(myPropItem)
 
             img.Save(System.IO.Path.GetFullPath(savePath & "withprops_" & System.IO.Path.GetFileName(IMGPATH)), GetImageFormat(IMGPATH))
+            img.Dispose()
 
             IMGWITHPROPSPATH = "UploadedFiles/" & "withprops_" & System.IO.Path.GetFileName(IMGPATH)
         End If

@@ -40,6 +40,7 @@ Public Class _Convert
         Dim PU As New ElementIT.PowUpload.Upload
         If PU.Files.Count > 0 Then
             With PU.Files.Item("file1")
+                If Array.IndexOf(New String() {".jpg", ".jpeg", ".gif", ".png", ".bmp"}, Path.GetExtension(.SafeFileName).ToLower()) < 0 Then Exit Sub
                 .SaveAs(uploadpath + .SafeFileName, True)
                 IMGPATH = "UploadedFiles/" + .SafeFileName
             End With
@@ -58,6 +59,7 @@ Public Class _Convert
             Dim b As Image
             b = System.Drawing.Image.FromFile(GetPathInside(Server.MapPath(""), IMGPATH.Replace("/", "\")))
             b.Save(GetPathInside(uploadpath, convname), ParseImageFormat(Request.Form("convertto")))
+            b.Dispose()
 
             CONVIMGPATH = "UploadedFiles/" + convname
         End If

@@ -38,6 +38,7 @@ Public Class CutRegion
         Dim PU As New ElementIT.PowUpload.Upload
         If PU.Files.Count > 0 Then
             With PU.Files.Item("file1")
+                If Array.IndexOf(New String() {".jpg", ".jpeg", ".gif", ".png", ".bmp"}, Path.GetExtension(.SafeFileName).ToLower()) < 0 Then Exit Sub
                 .SaveAs(uploadpath + .SafeFileName, True)
                 IMGPATH = "UploadedFiles/" + .SafeFileName
             End With
@@ -70,6 +71,9 @@ Public Class CutRegion
             g = Graphics.FromImage(newImage)
             g.DrawImage(b, 0, 0, region, GraphicsUnit.Pixel)
             newImage.Save(Path.GetFullPath(uploadpath & cuttedname), GetImageFormat(IMGPATH))
+            g.Dispose()
+            newImage.Dispose()
+            b.Dispose()
             CUTEDIMGPATH = "UploadedFiles/" + cuttedname
 
         End If

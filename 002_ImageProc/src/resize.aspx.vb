@@ -40,6 +40,7 @@ Public Class Resize
         Dim PU As New ElementIT.PowUpload.Upload
         If PU.Files.Count > 0 Then
             With PU.Files.Item("file1")
+                If Array.IndexOf(New String() {".jpg", ".jpeg", ".gif", ".png", ".bmp"}, Path.GetExtension(.SafeFileName).ToLower()) < 0 Then Exit Sub
                 .SaveAs(uploadpath + .SafeFileName, True)
                 IMGPATH = "UploadedFiles/" + .SafeFileName
             End With
@@ -77,6 +78,7 @@ Public Class Resize
                 AddShade(thumbBmp)
             End If
             thumbBmp.Save(Path.GetFullPath(uploadpath & thumbname), GetImageFormat(IMGPATH))
+            b.Dispose()
             THUMBIMGPATH = "UploadedFiles/" + thumbname
         End If
     End Sub
@@ -102,6 +104,12 @@ Public Class Resize
 
         Dim img_left_bottom As System.Drawing.Image = System.Drawing.Image.FromFile(Path.GetFullPath(Server.MapPath("") & "\images\shade_left_bottom.gif"))
         g.DrawImage(img_left_bottom, 0, bmp.Height - img_left_bottom.Height, img_left_bottom.Width, img_left_bottom.Height)
+        g.Dispose()
+        img_rightshade.Dispose()
+        img_shade_bottom.Dispose()
+        img_shade_right_top.Dispose()
+        img_shade_right_bottom.Dispose()
+        img_left_bottom.Dispose()
     End Sub
 
     Private Function GetPathInside(ByVal baseDir As String, ByVal relPath As String) As String

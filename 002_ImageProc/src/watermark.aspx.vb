@@ -44,6 +44,7 @@ Public Class Watermark
         Dim PU As New ElementIT.PowUpload.Upload
         If PU.Files.Count > 0 Then
             With PU.Files.Item("file1")
+                If Array.IndexOf(New String() {".jpg", ".jpeg", ".gif", ".png", ".bmp"}, Path.GetExtension(.SafeFileName).ToLower()) < 0 Then Exit Sub
                 .SaveAs(uploadpath + .SafeFileName, True)
                 IMGPATH = "UploadedFiles/" + .SafeFileName
             End With
@@ -57,7 +58,10 @@ Public Class Watermark
 
             Dim uploadpath As String = Server.MapPath("") & "\UploadedFiles\"
             Dim b As Bitmap
-            b = New Bitmap(GetPathInside(Server.MapPath(""), IMGPATH.Replace("/", "\")))
+            ' A copy in 32 bits a pixel: Graphics can't draw on an indexed image such as a GIF
+            Dim source As Image = Image.FromFile(GetPathInside(Server.MapPath(""), IMGPATH.Replace("/", "\")))
+            b = New Bitmap(source)
+            source.Dispose()
 
             Dim g As Graphics = Graphics.FromImage(b)
             If Request.Form("marktype") = "image" Then

@@ -20,7 +20,7 @@ namespace PowUploadCS
 			
 			if (LocalFile == null || ! File.Exists(LocalFile))
 			{
-				Response.Write ("File " + DownloadFile + " not exists!");
+				Response.Write ("File " + Server.HtmlEncode(DownloadFile) + " not exists!");
 			}
 			else
 			{
@@ -58,6 +58,7 @@ namespace PowUploadCS
 					}
 					catch (Exception) 
 					{
+						throw;
 					}
 				} 
 				finally

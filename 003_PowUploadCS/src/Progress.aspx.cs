@@ -32,7 +32,7 @@ namespace PowUploadCS
 
 			if ((myProgress.UploadStatus == ElementIT.PowUpload.UploadState.Scheduled) 
 				|| (myProgress.UploadStatus == ElementIT.PowUpload.UploadState.Uploading))				
-				metaRefresh = "<meta http-equiv=\"Refresh\" content=\"1;URL=Progress.aspx?UploadID=" + Request.QueryString.Get("UploadID") + "\">";
+				metaRefresh = "<meta http-equiv=\"Refresh\" content=\"1;URL=Progress.aspx?UploadID=" + Server.UrlEncode(Request.QueryString.Get("UploadID")) + "\">";
 			else
 				closeScript = "<script language='javascript'>top.close();</script>";
 

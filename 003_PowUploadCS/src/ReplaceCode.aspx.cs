@@ -20,9 +20,9 @@ namespace PowUploadCS
 			string upload_folder = Server.MapPath("") + "\\UploadedFiles\\";
 
 			fil = files["file1"];
-			Result.Text += "File <b>" + fil.FileName + "</b> was uploaded successfully<br>" ;
+			Result.Text += "File <b>" + Server.HtmlEncode(fil.FileName) + "</b> was uploaded successfully<br>" ;
 			Result.Text += "File size: <b>" + fil.ContentLength + " bytes</b><br>" ;
-			Result.Text += "File content type: <b>" + fil.ContentType + "</b><br>"  ;
+			Result.Text += "File content type: <b>" + Server.HtmlEncode(fil.ContentType) + "</b><br>"  ;
 			if (fil.FileName != "")
 				fil.SaveAs(upload_folder + ElementIT.PowUpload.UploadedFile.GetSafeName(fil.FileName));
 			Result.Text += "File was saved to the folder <b>" + upload_folder + "</b><br>" ;						

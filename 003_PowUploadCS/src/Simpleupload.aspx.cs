@@ -21,18 +21,18 @@ namespace PowUploadCS
 				ElementIT.PowUpload.UploadedFile fil = up.Files[i];
 				if (fil.ClientFilePath != "")
 				{
-					Result.Text += "File <b>" + fil.SafeFileName + "</b> was uploaded successfully<br>" ;
+					Result.Text += "File <b>" + Server.HtmlEncode(fil.SafeFileName) + "</b> was uploaded successfully<br>" ;
 					Result.Text += "File size: <b>" + fil.ContentLength + " bytes</b><br>" ;
-					Result.Text += "File content type: <b>" + fil.ContentType + "</b><br>"  ;
-					Result.Text += "File path on the client computer: <b>"  + fil.ClientFilePath + "</b><br>";
-					Result.Text += "File field name in the form: <b>"  + fil.FieldName + "</b><br>";
+					Result.Text += "File content type: <b>" + Server.HtmlEncode(fil.ContentType) + "</b><br>"  ;
+					Result.Text += "File path on the client computer: <b>"  + Server.HtmlEncode(fil.ClientFilePath) + "</b><br>";
+					Result.Text += "File field name in the form: <b>"  + Server.HtmlEncode(fil.FieldName) + "</b><br>";
 					Result.Text += "File temp path: <b>"  + fil.TempFileName + "</b><br>";						
 					fil.SaveAs(upload_folder + fil.SafeFileName, true);
 					Result.Text += "File was saved to folder <b>" + upload_folder + "</b><br><hr>" ;						
 				}
 			}
 
-			Result.Text += "Comment: <b>" + Request.Form["comment"] + "</b><br>"  ;						
+			Result.Text += "Comment: <b>" + Server.HtmlEncode(Request.Form["comment"]) + "</b><br>"  ;						
 		}
 
 		#region Web Form Designer generated code

@@ -21,11 +21,11 @@ namespace PowUploadCS
 			
 				ElementIT.PowUpload.UploadedFile fil = up.Files["file1"];
 				
-				Result.Text += "<hr>File <b>" + fil.SafeFileName + "</b> was uploaded successfully<br>" ;
+				Result.Text += "<hr>File <b>" + Server.HtmlEncode(fil.SafeFileName) + "</b> was uploaded successfully<br>" ;
 				Result.Text += "File size: <b>" + fil.ContentLength + " bytes</b><br>" ;
-				Result.Text += "File content type: <b>" + fil.ContentType + "</b><br>"  ;
-				Result.Text += "File path on the client computer: <b>"  + fil.ClientFilePath + "</b><br>";
-				Result.Text += "File field name in form: <b>"  + fil.FieldName + "</b><br>";
+				Result.Text += "File content type: <b>" + Server.HtmlEncode(fil.ContentType) + "</b><br>"  ;
+				Result.Text += "File path on the client computer: <b>"  + Server.HtmlEncode(fil.ClientFilePath) + "</b><br>";
+				Result.Text += "File field name in form: <b>"  + Server.HtmlEncode(fil.FieldName) + "</b><br>";
 				Result.Text += "File temp path: <b>"  + fil.TempFileName + "</b><br>";						
 				fil.SaveAs(upload_folder + fil.SafeFileName, true);
 				Result.Text += "File was saved to folder <b>" + upload_folder + "</b><br><hr>" ;						

@@ -43,6 +43,11 @@ namespace Tests
 			Assert.Contains("File field name in the form: <b>file1</b>", page);
 			Assert.DoesNotContain("<b>file2</b>", page);
 			Assert.Contains("Comment: <b>a note</b>", page);
+			page = site.Post("Simpleupload.aspx", F("file1", "Tom & Jerry.txt", "two"), F("comment", "Tom & Jerry"));
+			Assert.Contains("File <b>Tom &amp; Jerry.txt</b> was uploaded", page);
+			Assert.Contains("Comment: <b>Tom &amp; Jerry</b>", page);
+			WebException direct = Assert.Throws<WebException>(() => site.Get("UploadedFiles/simple.txt"));
+			Assert.Equal(HttpStatusCode.Forbidden, ((HttpWebResponse)direct.Response).StatusCode);
 		}
 
 		[Fact]
@@ -62,6 +67,7 @@ namespace Tests
 			string progress = site.Get("Progress.aspx?UploadID=" + id);
 			Assert.Contains("Refresh", progress);
 			Assert.Contains("Uploaded: 0%", progress);
+			Assert.Contains("URL=Progress.aspx?UploadID=a%26b\"", site.Get("Progress.aspx?UploadID=a%26b"));
 			string page = site.Post("Multiplefilesupload.aspx?UploadID=" + id, F("file1", "multi1.txt", "3"), F("file2", "multi2.txt", "4"));
 			Assert.Contains("File <b>multi2.txt</b> was uploaded successfully", page);
 			Assert.Equal("4", site.Saved("multi2.txt"));
@@ -109,6 +115,7 @@ namespace Tests
 			Assert.StartsWith("attachment", client.ResponseHeaders["Content-Disposition"]);
 			Assert.Equal("File ../Web.config not exists!", site.Get("Download.aspx?filepath=../Web.config"));
 			Assert.Equal("File none.txt not exists!", site.Get("Download.aspx?filepath=none.txt"));
+			Assert.Equal("File A &amp; B.txt not exists!", site.Get("Download.aspx?filepath=A+%26+B.txt"));
 		}
 	}
 

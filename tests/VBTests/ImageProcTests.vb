@@ -20,12 +20,12 @@ Public Class ImageProcTests
         Return New Bitmap(New MemoryStream(File.ReadAllBytes(Path.Combine(site.Folder, "UploadedFiles", name))))
     End Function
 
-    ''' <summary>A black PNG of 100 x 80, as the chars of its bytes.</summary>
-    Private Shared Function BlackPng() As String
+    ''' <summary>A black image of 100 x 80 in the format, as the chars of its bytes.</summary>
+    Private Shared Function BlackImage(ByVal format As ImageFormat) As String
         Dim image As New Bitmap(100, 80)
         Graphics.FromImage(image).Clear(Color.Black)
         Dim data As New MemoryStream()
-        image.Save(data, ImageFormat.Png)
+        image.Save(data, format)
         Return Encoding.GetEncoding(28591).GetString(data.ToArray())
     End Function
 
@@ -41,10 +41,12 @@ Public Class ImageProcTests
     Public Sub EachToolPageUploadsAnImageAndShowsIt()
         For Each page As String In {"convert.aspx", "cutregion.aspx", "resize.aspx", "watermark.aspx", "Our_AddProperties.aspx"}
             Dim name As String = "up_" & page & ".png"
-            Dim result As String = site.PostBack(page, "btnUploadFile", F("file1", name, BlackPng()))
+            Dim result As String = site.PostBack(page, "btnUploadFile", F("file1", name, BlackImage(ImageFormat.Png)))
             Assert.Contains("<input type=""hidden"" name=""IMGPATH"" value=""UploadedFiles/" & name & """>", result)
             Assert.Contains("<img src=""UploadedFiles/" & name & "?", result)
             Assert.Equal(New Size(100, 80), Written(name).Size)
+            Assert.Contains("name=""IMGPATH"" value=""images/land.jpg""", site.PostBack(page, "btnUploadFile", F("file1", page & ".txt", "text")))
+            Assert.False(File.Exists(Path.Combine(site.Folder, "UploadedFiles", page & ".txt")))
         Next
     End Sub
 
@@ -88,11 +90,20 @@ Public Class ImageProcTests
         Next
         Assert.True(darkest < 0.5)
 
-        site.PostBack("watermark.aspx", "btnUploadFile", F("file1", "dark.png", BlackPng()))
+        site.PostBack("watermark.aspx", "btnUploadFile", F("file1", "dark.png", BlackImage(ImageFormat.Png)))
         site.PostBack("watermark.aspx", "btnAdd", F("IMGPATH", "UploadedFiles/dark.png"), F("marktype", "image"), F("alpha", "255"))
         Dim logo As Bitmap = Written("water_dark.png")
         Assert.Equal(Color.Black.ToArgb(), logo.GetPixel(10, 10).ToArgb())
         Assert.Equal(Color.White.ToArgb(), logo.GetPixel(40, 40).ToArgb())
+
+        site.PostBack("watermark.aspx", "btnUploadFile", F("file1", "dark.gif", BlackImage(ImageFormat.Gif)))
+        site.PostBack("watermark.aspx", "btnAdd", F("IMGPATH", "UploadedFiles/dark.gif"), F("marktype", "text"), F("marktext", "MARK"), F("alpha", "255"))
+        Dim gif As Bitmap = Written("water_dark.gif")
+        Dim brightest As Single = 0
+        For x As Integer = 30 To 80
+            brightest = Math.Max(brightest, gif.GetPixel(x, 40).GetBrightness())
+        Next
+        Assert.True(brightest > 0.5)
     End Sub
 
     <Fact>
@@ -104,5 +115,8 @@ Public Class ImageProcTests
         page = site.PostBack("Our_AddProperties.aspx", "btnSetProps", F("IMGPATH", "images/land.jpg"), F("txtTitle", "New title"), F("txtComments", "c"), F("txtAuthor", "a"), F("txtKeywords", "k"), F("txtSubject", "s"))
         Assert.Contains("<img src=""UploadedFiles/withprops_land.jpg?", page)
         Assert.Equal(ImageFormat.Jpeg.Guid, Written("withprops_land.jpg").RawFormat.Guid)
+        site.PostBack("Our_AddProperties.aspx", "btnUploadFile", F("file1", "plain.bmp", BlackImage(ImageFormat.Bmp)))
+        page = site.PostBack("Our_AddProperties.aspx", "btnSetProps", F("IMGPATH", "UploadedFiles/plain.bmp"), F("txtTitle", "t"), F("txtComments", "c"), F("txtAuthor", "a"), F("txtKeywords", "k"), F("txtSubject", "s"))
+        Assert.Contains("<img src=""UploadedFiles/withprops_plain.bmp?", page)
     End Sub
 End Class

@@ -29,6 +29,11 @@ Public Class VBSiteTests
         Assert.Contains("File field name in the form: <b>file1</b>", page)
         Assert.DoesNotContain("<b>file2</b>", page)
         Assert.Contains("Comment: <b>a note</b>", page)
+        page = site.Post("Simpleupload.aspx", F("file1", "Tom & Jerry.txt", "two"), F("comment", "Tom & Jerry"))
+        Assert.Contains("File <b>Tom &amp; Jerry.txt</b> was uploaded", page)
+        Assert.Contains("Comment: <b>Tom &amp; Jerry</b>", page)
+        Dim direct As WebException = Assert.Throws(Of WebException)(Function() site.Get("UploadedFiles/simple.txt"))
+        Assert.Equal(HttpStatusCode.Forbidden, CType(direct.Response, HttpWebResponse).StatusCode)
     End Sub
 
     <Fact>
@@ -46,6 +51,7 @@ Public Class VBSiteTests
         Dim progress As String = site.Get("Progress.aspx?UploadID=" & id)
         Assert.Contains("content=""1;URL=Progress.aspx?UploadID=" & id & """", progress)
         Assert.Contains("<table width=""1""", progress)
+        Assert.Contains("URL=Progress.aspx?UploadID=a%26b""", site.Get("Progress.aspx?UploadID=a%26b"))
         Dim page As String = site.Post("Multiplefilesupload.aspx?UploadID=" & id, F("file1", "multi1.txt", "3"), F("file2", "multi2.txt", "4"))
         Assert.Contains("File <b>multi1.txt</b> was uploaded successfully", page)
         Assert.Equal("4", site.Saved("multi2.txt"))
@@ -79,5 +85,6 @@ Public Class VBSiteTests
         Assert.StartsWith("attachment", client.ResponseHeaders("Content-Disposition"))
         Dim config As String = Path.Combine(site.Folder, "Web.config")
         Assert.Equal("File " & config & " not exists!", site.Get("Download.aspx?filepath=" & config))
+        Assert.Equal("File A &amp; B.txt not exists!", site.Get("Download.aspx?filepath=A+%26+B.txt"))
     End Sub
 End Class
