@@ -39,7 +39,7 @@ namespace PowUploadCS
 		}
 
 		/// <summary>
-		/// ⁄ Required method for Designer support - do not modify
+		/// Required method for Designer support - do not modify
 		/// the contents of this method with the code editor.
 		/// </summary>
 		override protected void OnInit(System.EventArgs e)

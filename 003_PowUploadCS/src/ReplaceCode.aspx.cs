@@ -30,7 +30,7 @@ namespace PowUploadCS
 
 		#region Web Form Designer generated code
 		/// <summary>
-		/// ⁄ Required method for Designer support - do not modify
+		/// Required method for Designer support - do not modify
 		/// the contents of this method with the code editor.
 		/// </summary>
 		override protected void OnInit(System.EventArgs e)
