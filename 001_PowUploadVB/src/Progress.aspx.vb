@@ -36,7 +36,7 @@ Public Class Progress
             Request.QueryString("UploadID"))
 
         ' Percent done as int
-        PercentDone = CInt(myProgress.PercentDone)
+        PercentDone = myProgress.PercentDone
 
         ' Percent done as string + "%". Reset to at least 1 because it can be < 0
         If (PercentDone > 0) Then

@@ -91,8 +91,8 @@ Public Class AddProperties
                 Case 40095
                     txtSubject.Value = Encoding.Unicode.GetString(myPropItem.Value)
                 Case Else
-                    customProps.Text += "id:&nbsp;" & myPropItem.Id.ToString() & "&nbsp;Type:&nbsp;" & myPropItem.Type.ToString() & "&nbsp;Value:&nbsp;" & Server.HtmlEncode(System.Text.Encoding.Unicode.GetString(myPropItem.Value).ToString())
-                    customProps.Text += myPropItem.Id.ToString & "    " & Server.HtmlEncode(System.Text.Encoding.ASCII.GetString(myPropItem.Value).ToString)
+                    customProps.Text += "id:&nbsp;" & myPropItem.Id.ToString() & "&nbsp;Type:&nbsp;" & myPropItem.Type.ToString() & "&nbsp;Value:&nbsp;" & Server.HtmlEncode(System.Text.Encoding.Unicode.GetString(myPropItem.Value))
+                    customProps.Text += myPropItem.Id.ToString & "    " & Server.HtmlEncode(System.Text.Encoding.ASCII.GetString(myPropItem.Value))
             End Select
         Next myPropItem
         img.Dispose()
@@ -124,35 +124,35 @@ Public Class AddProperties
             myPropItem.Id = 40091
             myPropItem.Len = values.Length
             myPropItem.Value = values
-            myPropItem.Type = CShort(1)
+            myPropItem.Type = 1
             img.SetPropertyItem(myPropItem)
 
             values = Encoding.Unicode.GetBytes(txtComments.Value)
             myPropItem.Id = 40092
             myPropItem.Len = values.Length
             myPropItem.Value = values
-            myPropItem.Type = CShort(1)
+            myPropItem.Type = 1
             img.SetPropertyItem(myPropItem)
 
             values = Encoding.Unicode.GetBytes(txtAuthor.Value)
             myPropItem.Id = 40093
             myPropItem.Len = values.Length
             myPropItem.Value = values
-            myPropItem.Type = CShort(1)
+            myPropItem.Type = 1
             img.SetPropertyItem(myPropItem)
 
             values = Encoding.Unicode.GetBytes(txtKeywords.Value)
             myPropItem.Id = 40094
             myPropItem.Len = values.Length
             myPropItem.Value = values
-            myPropItem.Type = CShort(1)
+            myPropItem.Type = 1
             img.SetPropertyItem(myPropItem)
 
             values = Encoding.Unicode.GetBytes(txtSubject.Value)
             myPropItem.Id = 40095
             myPropItem.Len = values.Length
             myPropItem.Value = values
-            myPropItem.Type = CShort(1)
+            myPropItem.Type = 1
             img.SetPropertyItem(myPropItem)
 
             img.Save(System.IO.Path.GetFullPath(savePath & "withprops_" & System.IO.Path.GetFileName(IMGPATH)), GetImageFormat(IMGPATH))
@@ -175,15 +175,15 @@ Public Class AddProperties
         Dim strExtension As String
         strExtension = System.IO.Path.GetExtension(filename).ToLower
         Select Case strExtension
-            Case CType(".jpg", String)
+            Case ".jpg"
                 GetImageFormat = System.Drawing.Imaging.ImageFormat.Jpeg
-            Case CType(".bmp", String)
+            Case ".bmp"
                 GetImageFormat = System.Drawing.Imaging.ImageFormat.Bmp
-            Case CType(".gif", String)
+            Case ".gif"
                 GetImageFormat = System.Drawing.Imaging.ImageFormat.Gif
-            Case CType(".png", String)
+            Case ".png"
                 GetImageFormat = System.Drawing.Imaging.ImageFormat.Png
-            Case CType(".jpeg", String)
+            Case ".jpeg"
                 GetImageFormat = System.Drawing.Imaging.ImageFormat.Jpeg
             Case Else
                 GetImageFormat = System.Drawing.Imaging.ImageFormat.Jpeg

@@ -24,7 +24,7 @@ namespace PowUploadCS
 			
 			myProgress = new ElementIT.PowUpload.Progress(Request.QueryString.Get("UploadID"));
 			
-			PercentDone = (int) myProgress.PercentDone;
+			PercentDone = myProgress.PercentDone;
 			if (PercentDone > 0)
 				ProgressWidth = PercentDone.ToString() + "%";
 			else
