@@ -32,14 +32,13 @@ Public Class Download
         End If
 
         ' This file stream and reader will be used to read the file to the response stream in chunks
-        Dim fileReader As BinaryReader
+        Dim fileReader As BinaryReader = Nothing
 
         Dim fileName As String = HttpUtility.UrlEncode(Path.GetFileName(filePath))
         Dim size As Long = 1024000
         Dim fileSize As Long
 
         Dim inputStream As FileStream = Nothing
-        fileReader = Nothing
 
         Try
             inputStream = New FileStream(filePath, FileMode.Open, FileAccess.Read)

@@ -63,9 +63,7 @@ Public Class CutRegion
             reg_h = Int32.Parse(Request.Form("reg_h"))
             b = New Bitmap(GetPathInside(Server.MapPath(""), IMGPATH.Replace("/", "\")))
 
-            Dim rect As New System.Drawing.Rectangle(reg_x, reg_y, reg_w, reg_h)
-
-            Dim region As Rectangle = rect
+            Dim region As New Rectangle(reg_x, reg_y, reg_w, reg_h)
 
             Dim newImage As Bitmap = New Bitmap(region.Width, region.Height)
             g = Graphics.FromImage(newImage)
